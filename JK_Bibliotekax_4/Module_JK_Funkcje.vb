@@ -1,0 +1,8 @@
+Public Module Module_JK_Funkcje
+
+    ''' <summary>Lets the window repaint during long loops.</summary>
+    Public Sub oo()
+        Application.DoEvents()
+    End Sub
+
+End Module
