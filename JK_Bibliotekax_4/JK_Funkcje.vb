@@ -1,4 +1,3 @@
-Imports System.Globalization
 
 Public Module JK_Funkcje
 

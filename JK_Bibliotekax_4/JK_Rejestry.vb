@@ -1,4 +1,3 @@
-Imports Microsoft.Win32
 
 ''' <summary>The program's settings, as string values under HKEY_CURRENT_USER\Software\JK\(product name).</summary>
 Public Module JK_Rejestry

@@ -20,7 +20,7 @@ Public Module Module_Form_Status
     ''' adds a child of the last top-level node, without the code. "|" and line breaks divide the text into lines, a node each.</summary>
     Public Sub Form_Status_Dodaj_Opis(ByVal Tekst As String, ByVal Pogrubienie As Boolean, ByVal Klucz As String, ByVal Rozwin As Boolean, ByVal Wyczysc As Boolean)
         Dim drzewo As TreeView = Okno_Status()
-        Dim kod As String = If(Tekst Like "#[CPS]*", Tekst.Substring(0, 2), "")
+        Dim kod As String = If(Tekst Like "[#][CPS]*", Tekst.Substring(0, 2), "")
         Dim linie() As String = JK_Split(Tekst.Substring(kod.Length).Replace(vbCrLf, "|").Replace(vbLf, "|"), "|", StringSplitOptions.RemoveEmptyEntries)
         For Each linia As String In linie
             Dim wezel As New TreeNode(linia.Trim)

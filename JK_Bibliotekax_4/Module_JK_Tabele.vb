@@ -1,4 +1,3 @@
-Imports System.Data.SqlClient
 
 ''' <summary>The connection to the SQL Server of Optima's databases.</summary>
 Public Module Module_JK_Tabele

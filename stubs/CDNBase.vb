@@ -1,7 +1,5 @@
 ' Stand-in for Optima's COM objects (CDNBase): a plain in-memory replacement that lets the
 ' program run here. It is not Optima. Data lives per company for the life of the process.
-Imports System.Collections.Generic
-Imports System.Text.RegularExpressions
 
 Namespace CDNBase
 
@@ -144,7 +142,8 @@ Namespace CDNBase
             For Each r As Rekord In _Sesja.Tabela(_Nazwa)
                 If Regex.IsMatch(CStr(r.Pole(m.Groups(1).Value)), wzor, RegexOptions.IgnoreCase) Then Return r.Kopia()
             Next
-            Throw New Exception("Nie znaleziono obiektu: " & filtr)
+            ' As an Optima collection reached late-bound, the failure carries its cause as the inner exception.
+            Throw New Exception("Błąd wywołania " & _Nazwa & ".Item", New Exception("Nie znaleziono obiektu: " & filtr))
         End Function
 
     End Class

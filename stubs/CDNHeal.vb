@@ -1,6 +1,5 @@
 ' Stand-in for Optima's COM objects (CDNHeal): customers, currencies, payment forms and exchange
 ' rate types, kept in memory by the CDNBase stand-in. It is not Optima.
-Imports CDNBase
 
 Namespace CDNHeal
 

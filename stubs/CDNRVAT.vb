@@ -1,8 +1,5 @@
 ' Stand-in for Optima's COM objects (CDNRVAT): VAT register entries kept in memory by the
 ' CDNBase stand-in. It is not Optima: it has no exchange rates and computes nothing.
-Imports System.Collections.Generic
-Imports System.Globalization
-Imports CDNBase
 
 Namespace CDNRVAT
 
