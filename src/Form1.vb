@@ -128,8 +128,9 @@ Public Class Form1
                     rKontrahent_KNT.Finalny = 0
                     Try
                         If rKontrahent_KNT.NumerNIP.SprawdzNIP(DokVAT.Podmiot.Nip_Kraj, DokVAT.Podmiot.Nip) = 0 Then
+                            rKontrahent_KNT.Akronim = Now.Ticks
+                            Form_Status_Dodaj_Opis("#PBłędny NIP: " & NIP & " !" & "|Akronimem kontrahenta będzie: " & rKontrahent_KNT.Akronim, False, "", False, False)
                             NIP = ""
-                            Form_Status_Dodaj_Opis("#PBłędny NIP: " & NIP & " !" & "|Akronimem kontrahenta będzie: " & Now.Ticks, False, "", False, False)
                         Else
                             rKontrahent_KNT.NipE = DokVAT.Podmiot.Nip_Kraj & DokVAT.Podmiot.Nip
                         End If
@@ -138,7 +139,7 @@ Public Class Form1
                     End Try
                     '
                     rKontrahent_KNT.NumerNIP.NIPKraj = DokVAT.Podmiot.Nip_Kraj
-                    rKontrahent_KNT.Akronim = NIP
+                    If NIP <> "" Then rKontrahent_KNT.Akronim = NIP
                     rKontrahent_KNT.NipE = NIP
                 Else
                     ' Without any identifier the code is built from the current time and the

@@ -63,6 +63,22 @@ Public Class OptimaTests
     End Sub
 
     <Fact>
+    Public Sub Bledny_polski_NIP_daje_kontrahenta_z_kodem_czasu()
+        NaUI(Sub()
+                 Using f As Form1 = Okno()
+                     Form_Status_Drzewo?.Nodes.Clear()
+                     Wczytaj(f, Plik({Wiersz("K1", "Piotr Zieliński", "1234567890", "PL", "123.00", "23.00"), Wiersz("K2", "Ola Mak", "1234567891", "PL", "123.00", "23.00")}))
+                     Dim wyjscie As String = Importuj(f)
+                     Dim kody() As String = Linie(wyjscie, "Kontrahent: ").Select(Function(l) l.Split(";"c)(0).Substring(12)).ToArray()
+                     Assert.Equal(2, kody.Distinct().Count())
+                     Assert.All(kody, Sub(k) Assert.Matches("^\d{18}$", k))
+                     Assert.Contains("kontrahent " & kody(1) & " Ola Mak;", Linie(wyjscie, "VAT ")(1))
+                     Assert.Contains("Błędny NIP: PL1234567890 !" & vbLf & "Akronimem kontrahenta będzie: " & kody(0), Status())
+                 End Using
+             End Sub)
+    End Sub
+
+    <Fact>
     Public Sub Ten_sam_plik_drugi_raz_to_duplikat()
         NaUI(Sub()
                  Using f As Form1 = Okno()
