@@ -6,7 +6,6 @@ Public Module JK_Funkcje_Graficzne
     End Enum
 
     Public Enum _Ikona
-        Brak
         Blad
     End Enum
 

@@ -17,6 +17,13 @@ Public Module JK_Struktury
         Tak = 1
     End Enum
 
+    ''' <summary>A copy of the array with the element added at its end.</summary>
+    Private Function Dopisz(Of T)(ByVal Tablica() As T, ByVal Element As T) As T()
+        ReDim Preserve Tablica(Tablica.Length)
+        Tablica(Tablica.Length - 1) = Element
+        Return Tablica
+    End Function
+
     Public Structure Dokumenty_VAT_Class
 
         Private _Dokumenty() As Dokument_VAT_Class
@@ -29,9 +36,7 @@ Public Module JK_Struktury
         End Property
 
         Public Sub AddNew(ByVal Dokument As Dokument_VAT_Class)
-            _Dokumenty = Dokumenty_VAT
-            ReDim Preserve _Dokumenty(_Dokumenty.Length)
-            _Dokumenty(_Dokumenty.Length - 1) = Dokument
+            _Dokumenty = Dopisz(Dokumenty_VAT, Dokument)
         End Sub
 
     End Structure
@@ -91,9 +96,7 @@ Public Module JK_Struktury
         End Property
 
         Public Sub Pozycje_AddNew(ByVal Poz As Pozycja)
-            _Pozycje = Pozycje
-            ReDim Preserve _Pozycje(_Pozycje.Length)
-            _Pozycje(_Pozycje.Length - 1) = Poz
+            _Pozycje = Dopisz(Pozycje, Poz)
         End Sub
 
     End Structure
