@@ -28,7 +28,7 @@ Public Class UstawieniaTests
     <Fact>
     Public Sub AddNew_zapisuje_domyslna_tylko_gdy_brak_wartosci()
         Dim nazwa As String = "Test AddNew"
-        Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\JK\" & Application.ProductName).DeleteValue(nazwa, False)
+        Rejestr_Zapisz(nazwa, "", False)
         JK_Module1.MyApp_Par_Dodatkowe.AddNew(False, nazwa, "A", "", MyApp_Par_Dodatkowe_Class.Par_Dodatkowy.MyApp_Par_Dodatkowe_Enum_Typ_Elementow.ComboBox, {"A", "B"})
         Assert.Equal("A", Rejestr_Odczytaj(nazwa, False))
         Rejestr_Zapisz(nazwa, "B", False)
