@@ -271,13 +271,13 @@ Public Class Form1
 
                     Try
                         ' An empty tax number or "BRAK" goes straight to the generic customer.
-                        ' Identifiers of 1–4 characters are searched by GLN, because Dodaj_KNT
-                        ' stores short identifiers there. Longer ones are matched as a substring
-                        ' of Knt_Nip. Any exception from the lookup sends the document to
-                        ' Dodaj_KNT.
+                        ' Identifiers of 1–4 characters are searched by GLN with their country
+                        ' prefix, because Dodaj_KNT stores short identifiers there that way.
+                        ' Longer ones are matched as a substring of Knt_Nip. Any exception from
+                        ' the lookup sends the document to Dodaj_KNT.
                         If vat.Podmiot.Nip <> "" And vat.Podmiot.Nip.ToUpper <> "BRAK" Then
                             If vat.Podmiot.Nip.Length > 0 And vat.Podmiot.Nip.Length < 5 Then
-                                kta_KNT = JK_OPT_Sesja.CreateObject("CDN.Kontrahenci").Item("Knt_GLN='" & Filtr_Tekst(vat.Podmiot.Nip) & "'")
+                                kta_KNT = JK_OPT_Sesja.CreateObject("CDN.Kontrahenci").Item("Knt_GLN='" & Filtr_Tekst(vat.Podmiot.Nip_Kraj & vat.Podmiot.Nip) & "'")
                             Else
                                 kta_KNT = JK_OPT_Sesja.CreateObject("CDN.Kontrahenci").Item("Knt_Nip like '%" & Filtr_Like(vat.Podmiot.Nip) & "%'")
                             End If
@@ -365,6 +365,7 @@ Public Class Form1
                             End If
                         Catch ex As Exception
                             JK_Bibliotekax_4.Module_JK_Funkcje.oo()
+                            Throw
                         End Try
                     Next
 

@@ -65,7 +65,7 @@ Namespace CDNRVAT
     End Class
 
     Public Class VATElement
-        Public Stawka As Double
+        Public Stawka As Decimal
         Public Flaga, Odliczenia, RodzajZakupu As Integer
         Public Netto, VAT As Decimal
     End Class

@@ -97,13 +97,16 @@ Public Class OptimaTests
     Public Sub Status_oznacza_zapisany_i_bledny_dokument()
         NaUI(Sub()
                  Using f As Form1 = Okno()
-                     Wczytaj(f, Plik({Wiersz("S1", "Olaf Berg", "", "SE", "125.00", "25.00"), Wiersz("S2", "Olaf Berg", "", "SE", "125.00", "25.00", waluta:="JPY")}))
+                     ' S3's second line has gross equal to VAT, a rate Optima cannot take: the document must not be saved without it.
+                     Wczytaj(f, Plik({Wiersz("S1", "Olaf Berg", "", "SE", "125.00", "25.00"), Wiersz("S2", "Olaf Berg", "", "SE", "125.00", "25.00", waluta:="JPY"),
+                                      Wiersz("S3", "Olaf Berg", "", "SE", "125.00", "25.00"), Wiersz("S3", "Olaf Berg", "", "SE", "10.00", "10.00")}))
                      Form_Status_Drzewo.Nodes.Clear()
-                     Importuj(f)
+                     Assert.Single(Linie(Importuj(f), "VAT "))
                      Dim dokumenty = Form_Status_Drzewo.Nodes.Cast(Of TreeNode).Where(Function(w) w.Text.StartsWith("Dokument: ")).ToArray()
-                     Assert.Equal(2, dokumenty.Length)
+                     Assert.Equal(3, dokumenty.Length)
                      Assert.EndsWith(" - Wykonano", dokumenty(0).Nodes.Cast(Of TreeNode).Last().Text)
                      Assert.EndsWith(" - Błąd", dokumenty(1).Nodes.Cast(Of TreeNode).Last().Text)
+                     Assert.Contains("Błąd generowania zapisu VAT!", String.Join(vbLf, dokumenty(2).Nodes.Cast(Of TreeNode).Select(Function(w) w.Text)))
                  End Using
              End Sub)
     End Sub
