@@ -1,7 +1,7 @@
 Public Module Module_JK_Funkcje
 
     ''' <summary>Lets the window repaint during long loops.</summary>
-    Public Sub oo()
+    Public Sub JK_DoEvents()
         Application.DoEvents()
     End Sub
 

@@ -135,7 +135,7 @@ Public Class Form1
                             rKontrahent_KNT.NipE = DokVAT.Podmiot.Nip_Kraj & DokVAT.Podmiot.Nip
                         End If
                     Catch ex As Exception
-                        JK_Bibliotekax_4.Module_JK_Funkcje.oo()
+                        JK_Bibliotekax_4.Module_JK_Funkcje.JK_DoEvents()
                     End Try
                     '
                     rKontrahent_KNT.NumerNIP.NIPKraj = DokVAT.Podmiot.Nip_Kraj
@@ -364,7 +364,7 @@ Public Class Form1
                                 rVat_Element.VAT = CDec(kt.VAT_Wal)
                             End If
                         Catch ex As Exception
-                            JK_Bibliotekax_4.Module_JK_Funkcje.oo()
+                            JK_Bibliotekax_4.Module_JK_Funkcje.JK_DoEvents()
                             Throw
                         End Try
                     Next
@@ -485,7 +485,7 @@ Public Class Form1
 
                         End If
 
-                        oo()
+                        JK_DoEvents()
                         ' These header fields are rewritten on every row of the same invoice, so
                         ' the buyer, address and dates of its last row are the ones kept. All four
                         ' dates come from column 2.
@@ -603,7 +603,7 @@ Public Class Form1
 
                         End If
 
-                        oo()
+                        JK_DoEvents()
 
                     Next wie
 
