@@ -31,7 +31,7 @@ Public Module Module_JK_Tabele
 
     ''' <summary>Records in the open company database (table JK_STAT, created when missing) that this program,
     ''' with its version, works on it, and when.</summary>
-    Public Sub Tabeal_STAT()
+    Public Sub Tabela_STAT()
         With Tabela_WykonajPolecenie_Baza_Command
             .Parameters.Clear()
             .CommandText = "IF OBJECT_ID('dbo.JK_STAT') IS NULL CREATE TABLE dbo.JK_STAT (Program nvarchar(200), Wersja nvarchar(50), Data datetime); " & _

@@ -691,7 +691,7 @@ Public Class Form1
             Module_JK_Tabele.Tabela_WykonajPolecenie_Baza_Command.CommandTimeout = 15
             Module_JK_Tabele.Tabela_WykonajPolecenie_Baza_Command.CommandType = CommandType.Text
 
-            Module_JK_Tabele.Tabeal_STAT()
+            Module_JK_Tabele.Tabela_STAT()
         End If
 
     End Sub
