@@ -439,11 +439,11 @@ Public Class Form1
 
                 ' The encoding name comes from the setting registered in the constructor, which
                 ' offers only Windows-1250 or UTF-8.
-                Dim e1250 As System.Text.Encoding = System.Text.Encoding.GetEncoding(Rejestr_Odczytaj("Kodowanie znaków <Windows-1250/UTF-8>", False))
+                Dim kodowanie As System.Text.Encoding = System.Text.Encoding.GetEncoding(Rejestr_Odczytaj("Kodowanie znaków <Windows-1250/UTF-8>", False))
 
                 ' With detectEncodingFromByteOrderMarks set to True, a byte-order mark in the file
                 ' overrides the encoding chosen in the settings.
-                Dim myStreamReader As New System.IO.StreamReader(OpenFileDialog1.FileName, e1250, True)
+                Dim myStreamReader As New System.IO.StreamReader(OpenFileDialog1.FileName, kodowanie, True)
                 txt = myStreamReader.ReadToEnd
                 myStreamReader.Close()
 
@@ -663,7 +663,7 @@ Public Class Form1
 
     End Sub
 
-    Private Sub ComboBox1_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ComboBox_Bazy_Wielofirmowosc.SelectedIndexChanged
+    Private Sub ComboBox_Bazy_Wielofirmowosc_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ComboBox_Bazy_Wielofirmowosc.SelectedIndexChanged
 
         '' -->
         '' --> Przeniesione aby odswiezyc baze glowna firmy która jest wybrana
