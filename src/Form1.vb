@@ -83,8 +83,7 @@ Public Class Form1
     '
     Function Dodaj_KNT(ByVal DokVAT As Dokument_VAT_Class) As CDNHeal.Kontrahent
 
-        Dim rKontrahent_KNT As New CDNHeal.Kontrahent
-        rKontrahent_KNT = Nothing
+        Dim rKontrahent_KNT As CDNHeal.Kontrahent = Nothing
 
         ' In generic mode no customer is ever created.
         If RadioButton_Nieokreslony.Checked = True Then
@@ -267,7 +266,7 @@ Public Class Form1
                     '
                     JK_OPT_Sesja = JK_OPT_Login.CreateSession
                     Dim rVat As CDNRVAT.VAT = JK_OPT_Sesja.CreateObject("CDN.RejestryVat").AddNew
-                    Dim kta_KNT As New CDNHeal.Kontrahent
+                    Dim kta_KNT As CDNHeal.Kontrahent = Nothing
 
                     Try
                         ' An empty tax number or "BRAK" goes straight to the generic customer.
@@ -303,9 +302,9 @@ Public Class Form1
                     Form_Status_Dodaj_Opis("#S    Ustawiono rejestr: " & rVat.Rejestr, False, "", False, False)
                     rVat.DataZap = vat.DataZapisu
 
-                    ' For type 2 only the operation and issue dates are set. Other types also get
-                    ' the tax obligation and deduction dates.
-                    If vat.TypRejestru = 2 Then
+                    ' For a sales entry only the operation and issue dates are set. Other types
+                    ' also get the tax obligation and deduction dates.
+                    If vat.TypRejestru = Dokument_VAT_Class._TypRejestru.Sprzedaży Then
                         rVat.DataOpe = vat.DataOperacji
                         rVat.DataWys = vat.DataWystawienia
 
@@ -451,7 +450,7 @@ Public Class Form1
 
                     '--> Dzielienie wczytanego pliku do Tablicy wierszy
                     '
-                    Dim Wiersze() As String = JK_Split(txt, vbCrLf.ToString, StringSplitOptions.RemoveEmptyEntries)
+                    Dim Wiersze() As String = JK_Split(txt, vbCrLf, StringSplitOptions.RemoveEmptyEntries)
                     Dim Cele() As String = {}
                     Dim Nr_Faktury As String = ""
                     Dim StawkaVAT As Double = 0
@@ -465,7 +464,7 @@ Public Class Form1
                         ' Fields are read by fixed position up to index 41. A shorter row throws,
                         ' which ends the whole read in the decode-error message with the import
                         ' button left disabled.
-                        Cele = Wiersze(wie).Split(Chr(9))
+                        Cele = Wiersze(wie).Split(ControlChars.Tab)
 
                         ' Consecutive rows with the same number in column 0 form one document.
                         ' Rows of one invoice must be adjacent, because a repeat of that number
