@@ -584,7 +584,7 @@ Public Class Form1
                             ' The fee line's rate keeps two decimals, rounded away from zero,
                             ' unlike the whole-percent goods line. For example, gross 12.30 and
                             ' VAT 2.30 gives net 10.00 and a rate of 23.00.
-                            _Pozycja.StawkaVAT = CStr(Math.Round(((_Pozycja.VAT_Wal * 100) / _Pozycja.Netto_Wal), 2, MidpointRounding.AwayFromZero))
+                            _Pozycja.StawkaVAT = Math.Round(((_Pozycja.VAT_Wal * 100) / _Pozycja.Netto_Wal), 2, MidpointRounding.AwayFromZero)
 
                             If _Pozycja.StawkaVAT = 0 And _Dokument_VAT.RodzajTransakcji = RodzajTransakcji_Enum.WewnątrzwspólnotowaDostawaTowarow Then
                                 _Pozycja.StawkaVAT_Flaga = StawkaVAT_Flaga_Enum.NPD
